@@ -1,0 +1,1 @@
+ALTER TABLE Employees ADD Une_Id int NULL;

@@ -1,0 +1,10 @@
+ALTER TABLE Employees ADD CONSTRAINT PK_Employees PRIMARY KEY (emp_IC);
+ALTER TABLE Modules ADD CONSTRAINT PK_Modules PRIMARY KEY (mod_Id);
+ALTER TABLE Forms ADD CONSTRAINT PK_Forms PRIMARY KEY (frm_Id);
+ALTER TABLE Rols ADD CONSTRAINT PK_Rols PRIMARY KEY (rol_Id);
+ALTER TABLE InterfaceLanguage ADD CONSTRAINT PK_InterfaceLanguage PRIMARY KEY (lan_Id);
+ALTER TABLE Module_Employee ADD CONSTRAINT PK_Module_Employee PRIMARY KEY (mod_Id, emp_IC);
+ALTER TABLE Module_Employee ADD CONSTRAINT FK_Module_Employee_Modules FOREIGN KEY (mod_Id) REFERENCES Modules (mod_Id);
+ALTER TABLE Module_Employee ADD CONSTRAINT FK_Module_Employee_Employees FOREIGN KEY (emp_IC) REFERENCES Employees (emp_IC);
+ALTER TABLE Form_Module ADD CONSTRAINT FK_Form_Module_Forms FOREIGN KEY (frm_Id) REFERENCES Forms (frm_Id);
+ALTER TABLE Role_Module ADD CONSTRAINT FK_Role_Module_Rols FOREIGN KEY (rol_Id) REFERENCES Rols (rol_Id);

@@ -1,0 +1,1 @@
+INSERT INTO Suggestions (sug_Id, sug_Text, emp_IC) VALUES (1, 'Buzon de sugerencias abierto', 0);

@@ -1,0 +1,1 @@
+CREATE TABLE AuditPrograms (ap_Id int NOT NULL, ap_Year int NULL, ap_Description varchar(200) NULL);

@@ -1,0 +1,1 @@
+CREATE TABLE Une (une_Id int NOT NULL, une_Name varchar(100) NULL);

@@ -1,0 +1,1 @@
+INSERT INTO Une (une_Id, une_Name) VALUES (1, 'Principal');

@@ -1,0 +1,1 @@
+ALTER TABLE IndicatorType ADD ind_Unit varchar(20) NULL;

@@ -1,0 +1,1 @@
+ALTER TABLE Rols ADD rol_Description varchar(200) NULL;

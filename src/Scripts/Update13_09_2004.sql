@@ -1,0 +1,1 @@
+ALTER TABLE Modules ADD mod_Version varchar(20) NULL;

@@ -1,0 +1,1 @@
+CREATE TABLE Objectives (obj_Id int NOT NULL, obj_Name varchar(200) NULL);

@@ -1,0 +1,1 @@
+ALTER TABLE Source ADD src_Order int NULL;

@@ -1,0 +1,1 @@
+ALTER TABLE Modules ADD Une_Id int NULL;

@@ -1,0 +1,1 @@
+ALTER TABLE ManagementSystem ADD ms_Description varchar(200) NULL;

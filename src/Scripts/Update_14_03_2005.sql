@@ -1,0 +1,1 @@
+ALTER TABLE Employees ADD emp_Phone varchar(30) NULL;

@@ -1,0 +1,1 @@
+ALTER TABLE Forms ADD frm_Order int NULL;

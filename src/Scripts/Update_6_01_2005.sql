@@ -1,0 +1,1 @@
+ALTER TABLE Employees ADD emp_Email varchar(100) NULL;

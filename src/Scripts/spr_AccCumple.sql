@@ -1,0 +1,1 @@
+CREATE PROCEDURE spr_AccCumple AS RETURN;

@@ -1,0 +1,1 @@
+CREATE PROCEDURE spr_AudActions AS RETURN;

@@ -1,0 +1,1 @@
+CREATE PROCEDURE spr_CoursesPerEmployee AS RETURN;

@@ -1,0 +1,1 @@
+CREATE PROCEDURE spr_LegVencDate AS RETURN;

@@ -1,0 +1,1 @@
+CREATE PROCEDURE spr_NNCPackTypePerPeriod AS RETURN;

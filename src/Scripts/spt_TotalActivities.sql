@@ -1,0 +1,1 @@
+CREATE PROCEDURE spt_TotalActivities AS RETURN;

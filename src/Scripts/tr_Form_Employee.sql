@@ -1,0 +1,1 @@
+CREATE TRIGGER tr_Form_Employee ON Form_Employee AFTER INSERT, UPDATE AS RETURN;

@@ -1,0 +1,1 @@
+CREATE TRIGGER tr_IntPartiesType ON IntPartiesType AFTER INSERT, UPDATE AS RETURN;

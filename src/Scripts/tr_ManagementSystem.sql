@@ -1,0 +1,1 @@
+CREATE TRIGGER tr_ManagementSystem ON ManagementSystem AFTER INSERT, UPDATE AS RETURN;

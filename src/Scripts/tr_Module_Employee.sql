@@ -1,0 +1,1 @@
+CREATE TRIGGER tr_Module_Employee ON Module_Employee AFTER INSERT, UPDATE AS RETURN;
