@@ -34,4 +34,16 @@ Public Class DBDemoSpanishTests
         Assert.Equal(0, Install("1"))
         Assert.Equal({"P|153", "TR|14"}, Server.Query("SGI", "SELECT xtype || '|' || count(DISTINCT name) FROM sysobjects GROUP BY xtype HAVING xtype <> 'F' ORDER BY xtype"))
     End Sub
+
+    <Fact>
+    Public Sub EachDatedUpdateRunsOnTheDatabaseThatInstallAppBuilt()
+        Dim demo As New DBCustomSGI.DBDemoSpanish()
+        Dim jobs As Action() = {AddressOf demo.InstallApp, AddressOf demo.Update14_Jul_04, AddressOf demo.Update16_Jul_04,
+            AddressOf demo.Update23_Jul_04, AddressOf demo.Update27_Jul_04, AddressOf demo.Update29_Jul_04, AddressOf demo.Update8_Aug_04,
+            AddressOf demo.Update12_Aug_04, AddressOf demo.Update_14_Ene_05, AddressOf demo.Update_01_Feb_05, AddressOf demo.Update_25052005,
+            AddressOf demo.Update_03062005, AddressOf demo.Update_22072005}
+        Assert.Equal(0, StandIn.ClosingBoxes(Sub() Array.ForEach(jobs, Sub(job) job())))
+        Assert.Equal({"sgi|" & demo.Crypt("<admin-password>")}, Server.Query("MSSQLSERVER", "SELECT emp_UserName || '|' || emp_Password FROM Employees WHERE emp_IC = 0"))
+        Assert.Equal({"0"}, Server.Query("MSSQLSERVER", "SELECT (SELECT count(*) FROM Authorizedmodules WHERE Une_Id IS NOT 1) + (SELECT count(*) FROM Abilities WHERE Une_Id IS NOT 1)"))
+    End Sub
 End Class

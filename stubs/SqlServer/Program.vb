@@ -246,7 +246,7 @@ Class Session
     End Function
 
     Private Function Execute(sql As String, reply As MemoryStream) As Integer
-        Dim m As Match
+        Dim m As Match = Nothing
         SyncLock Instance.Lock
             If Matches(sql, "^USE\s+" & Name & "$", m) Then
                 Dim target As String = m.Groups(1).Value
@@ -346,7 +346,7 @@ Class Session
             Return Math.Max(0, Instance.Run(db, sql))
         Catch ex As SqliteException
             Dim message As String = ex.Message
-            Dim m As Match
+            Dim m As Match = Nothing
             If Matches(message, "no such table: (?:\w+\.)?(\w+)", m) Then Throw New SqlError(208, "Invalid object name '" & m.Groups(1).Value & "'.")
             If Matches(message, "no such column: (\w+)", m) Then Throw New SqlError(207, "Invalid column name '" & m.Groups(1).Value & "'.")
             If Matches(message, "(?:table|index) \[?(\w+)\]? already exists", m) Then Throw New SqlError(2714, "There is already an object named '" & m.Groups(1).Value & "' in the database.")
