@@ -26,4 +26,15 @@ Public Class SetupTests
         Assert.False(File.Exists("\DOS.txt"))
         Assert.False(File.Exists(Server.FileOf("SGI", "SGI")))
     End Sub
+
+    <Fact>
+    Public Sub SetupStopsAtTheFirstInstallerThatFails()
+        Dim code As Integer = -1
+        File.Delete(Server.FileOf("MSSQLSERVER", "SGI"))
+        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\SIGMA", False)
+
+        Assert.Equal(1, StandIn.ClosingBoxes(Sub() code = Setup.Program.Main({"/Button=0"})))
+        Assert.Equal(1, code)
+        Assert.Null(Registry.LocalMachine.OpenSubKey("SOFTWARE\SIGMA"))
+    End Sub
 End Class
