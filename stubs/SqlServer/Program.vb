@@ -96,23 +96,24 @@ Class Instance
     End Function
 
     Public Shared Function Run(db As SqliteConnection, sql As String, ParamArray values As Object()) As Integer
-        Using command As SqliteCommand = db.CreateCommand()
-            command.CommandText = sql
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("$" & i, If(values(i), DBNull.Value))
-            Next
+        Using command As SqliteCommand = Prepare(db, sql, values)
             Return command.ExecuteNonQuery()
         End Using
     End Function
 
     Public Shared Function Count(db As SqliteConnection, sql As String, ParamArray values As Object()) As Long
-        Using command As SqliteCommand = db.CreateCommand()
-            command.CommandText = sql
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("$" & i, values(i))
-            Next
+        Using command As SqliteCommand = Prepare(db, sql, values)
             Return CLng(command.ExecuteScalar())
         End Using
+    End Function
+
+    Private Shared Function Prepare(db As SqliteConnection, sql As String, values As Object()) As SqliteCommand
+        Dim command As SqliteCommand = db.CreateCommand()
+        command.CommandText = sql
+        For i As Integer = 0 To values.Length - 1
+            command.Parameters.AddWithValue("$" & i, If(values(i), DBNull.Value))
+        Next
+        Return command
     End Function
 End Class
 
@@ -122,8 +123,7 @@ Class Session
     Private ReadOnly Client As TcpClient
     Private ReadOnly Stream As NetworkStream
     Private ReadOnly Instance As Instance
-    Private LoginDatabase As String = "master"
-    Private Database As String
+    Private Database As String = "master"
     Private PacketSize As Integer = 4096
 
     Public Sub New(client As TcpClient, instance As Instance)
@@ -144,7 +144,7 @@ Class Session
             If type <> &H10 OrElse Not Login(message) Then Return
             Do
                 message = Receive(type, status)
-                If (status And 8) <> 0 Then Database = LoginDatabase
+                If (status And 8) <> 0 Then Database = "master"
                 If type = 1 Then
                     Dim headers As Integer = BitConverter.ToInt32(message, 0)
                     Send(Batch(Encoding.Unicode.GetString(message, headers, message.Length - headers)))
@@ -152,7 +152,7 @@ Class Session
                     Send(Done(&H20, 0))
                 End If
             Loop
-        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is EndOfStreamException
+        Catch ex As IOException
         Finally
             Client.Close()
         End Try
@@ -190,7 +190,6 @@ Class Session
 
     Private Function Login(data As Byte()) As Boolean
         Dim at As Func(Of Integer, Integer) = Function(offset) BitConverter.ToUInt16(data, offset)
-        If at(70) > 0 Then LoginDatabase = Encoding.Unicode.GetString(data, at(68), at(70) * 2)
         Dim incoming As Byte() = data.AsSpan(at(78), at(80)).ToArray()
         Using check As New NegotiateAuthentication(New NegotiateAuthenticationServerOptions())
             Do
@@ -206,12 +205,6 @@ Class Session
                 incoming = Receive(type, status)
             Loop
         End Using
-        If Not Instance.Exists(LoginDatabase) Then
-            Send(Concat(Failure(New SqlError(4060, "Cannot open database """ & LoginDatabase &
-                                                   """ requested by the login. The login failed.")), Done(2, 0)))
-            Return False
-        End If
-        Database = LoginDatabase
         PacketSize = BitConverter.ToInt32(data, 8)
         Dim ack As New MemoryStream()
         ack.Write(New Byte() {1, &H74, 0, 0, 4})
