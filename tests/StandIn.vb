@@ -52,9 +52,13 @@ Public Class StandIn
         Dim closer As New Thread(
             Sub()
                 While running
-                    For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                        If seen.Add(box) Then box.BeginInvoke(New Action(AddressOf box.Close))
-                    Next
+                    Try
+                        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                            If seen.Add(box) Then box.BeginInvoke(New Action(AddressOf box.Close))
+                        Next
+                    Catch ex As InvalidOperationException
+                        ' A box opened or closed while the list was read: read it again.
+                    End Try
                     Thread.Sleep(100)
                 End While
             End Sub)
