@@ -17,18 +17,14 @@ Public Class DBCustomSGITests
         Return StandIn.ClosingBoxes(Sub() installer.Install(New Hashtable()))
     End Function
 
-    Private Function Routines() As String()
-        Return Server.Query("MSSQLSERVER", "SELECT xtype || '|' || count(DISTINCT name) FROM sysobjects GROUP BY xtype HAVING xtype <> 'F' ORDER BY xtype")
-    End Function
-
     <Fact>
     Public Sub InstallUpdatesTheSgiDatabaseThatInstallAppBuilt()
         Assert.Equal(0, StandIn.ClosingBoxes(Sub() Call New DBCustomSGI.DBCustomSGI().InstallApp()))
         Assert.Equal(0, Install())
         ' Procedures() creates 119 procedures and Triggers() 22 triggers.
-        Assert.Equal({"P|119", "TR|22"}, Routines())
+        Assert.Equal({"P|119", "TR|22"}, Server.Routines("MSSQLSERVER"))
         Assert.Equal(0, Install())
-        Assert.Equal({"P|119", "TR|22"}, Routines())
+        Assert.Equal({"P|119", "TR|22"}, Server.Routines("MSSQLSERVER"))
         Assert.Equal({"frmReports"}, Server.Query("MSSQLSERVER", "SELECT frm_Name FROM Forms WHERE frm_Id = 60"))
     End Sub
 

@@ -27,12 +27,12 @@ Public Class DBDemoSpanishTests
         Assert.Equal({"0", "3"}, Server.Query("SGI", "SELECT count(*) FROM Module_Employee WHERE me_Check IS NOT 1 UNION ALL SELECT count(*) FROM Module_Employee"))
         Assert.Equal({"0"}, Server.Query("SGI", "SELECT count(*) FROM Modules WHERE SerialNumber IS NOT NULL"))
         ' Procedures() creates 153 procedures and Triggers() 14 triggers, each on its own table.
-        Assert.Equal({"P|153", "TR|14"}, Server.Query("SGI", "SELECT xtype || '|' || count(DISTINCT name) FROM sysobjects GROUP BY xtype HAVING xtype <> 'F' ORDER BY xtype"))
+        Assert.Equal({"P|153", "TR|14"}, Server.Routines("SGI"))
         Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\SIGMA")
         Assert.Equal({"(local)\SGI", "sa", "<sa-password>"}, {key.GetValue("Servidor"), key.GetValue("UserId"), key.GetValue("Pwd")})
 
         Assert.Equal(0, Install("1"))
-        Assert.Equal({"P|153", "TR|14"}, Server.Query("SGI", "SELECT xtype || '|' || count(DISTINCT name) FROM sysobjects GROUP BY xtype HAVING xtype <> 'F' ORDER BY xtype"))
+        Assert.Equal({"P|153", "TR|14"}, Server.Routines("SGI"))
     End Sub
 
     <Fact>

@@ -45,6 +45,11 @@ Public Class StandIn
         Return rows.ToArray()
     End Function
 
+    ''' <summary>How many procedures (P) and triggers (TR) SGI holds on an instance.</summary>
+    Public Function Routines(instance As String) As String()
+        Return Query(instance, "SELECT xtype || '|' || count(DISTINCT name) FROM sysobjects GROUP BY xtype HAVING xtype <> 'F' ORDER BY xtype")
+    End Function
+
     ''' <summary>Runs a job and closes each message box that it shows; gives how many it showed.</summary>
     Public Shared Function ClosingBoxes(job As Action) As Integer
         Dim seen As New HashSet(Of Form)
