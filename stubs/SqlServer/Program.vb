@@ -308,11 +308,11 @@ Class Session
             If Not IsTable(db, table) Then Throw New SqlError(4902, "Cannot find the object """ & table & """ because it does not exist or you do not have permissions.")
             If Not IsTable(db, referenced) Then Throw New SqlError(1767, "Foreign key '" & key & "' references invalid table '" & referenced & "'.")
             Taken(db, key)
-            For Each column As String In m.Groups(3).Value.Split(","c)
-                If Not IsColumn(db, table, column) Then Throw New SqlError(1769, "Foreign key '" & key & "' references invalid column '" & column.Trim(" "c, "["c, "]"c) & "' in referencing table '" & table & "'.")
+            For Each column As String In Columns(m.Groups(3).Value)
+                If Not IsColumn(db, table, column) Then Throw New SqlError(1769, "Foreign key '" & key & "' references invalid column '" & column & "' in referencing table '" & table & "'.")
             Next
-            For Each column As String In m.Groups(5).Value.Split(","c)
-                If Not IsColumn(db, referenced, column) Then Throw New SqlError(1770, "Foreign key '" & key & "' references invalid column '" & column.Trim(" "c, "["c, "]"c) & "' in referenced table '" & referenced & "'.")
+            For Each column As String In Columns(m.Groups(5).Value)
+                If Not IsColumn(db, referenced, column) Then Throw New SqlError(1770, "Foreign key '" & key & "' references invalid column '" & column & "' in referenced table '" & referenced & "'.")
             Next
             Instance.Run(db, "INSERT INTO sysobjects (name, xtype, parent, text) VALUES ($0, 'F', $1, $2)", key, table, m.Value)
         End Using
@@ -330,7 +330,12 @@ Class Session
     End Function
 
     Private Shared Function IsColumn(db As SqliteConnection, table As String, column As String) As Boolean
-        Return Instance.Count(db, "SELECT count(*) FROM pragma_table_info($0) WHERE name = $1 COLLATE NOCASE", table, column.Trim(" "c, "["c, "]"c)) > 0
+        Return Instance.Count(db, "SELECT count(*) FROM pragma_table_info($0) WHERE name = $1 COLLATE NOCASE", table, column) > 0
+    End Function
+
+    ''' <summary>The column names of a constraint's list, without spaces or brackets.</summary>
+    Private Shared Function Columns(list As String) As IEnumerable(Of String)
+        Return list.Split(","c).Select(Function(column) column.Trim(" "c, "["c, "]"c))
     End Function
 
     ''' <summary>Runs a statement on SQLite; its errors come back as SQL Server words them where one fits.</summary>
