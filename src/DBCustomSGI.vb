@@ -45,9 +45,9 @@ Imports System.IO
             ' the handler below.
             Dim _Asm As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
             Dim Stream As Stream = _Asm.GetManifestResourceStream(_Asm.GetName().Name + "." + Names)
-            Dim Reader As New StreamReader(Stream)
-
-            Return Reader.ReadToEnd()
+            Using Reader As New StreamReader(Stream)
+                Return Reader.ReadToEnd()
+            End Using
         Catch ex As Exception
             ' The message box appears during setup before the error is passed on, so the installer
             ' still sees the failure.
@@ -61,11 +61,11 @@ Imports System.IO
         ' to run one after another.
         Dim command As SqlCommand = New SqlCommand(Sql, SqlConnection1)
         command.Connection.Open()
-        ' The connection string starts in master, so the target database has to be selected after
-        ' Open and before the command runs.
-        command.Connection.ChangeDatabase(DatabaseName)
 
         Try
+            ' The connection string starts in master, so the target database has to be selected after
+            ' Open and before the command runs.
+            command.Connection.ChangeDatabase(DatabaseName)
             ' The whole script goes to the server as a single batch, and the server does not
             ' understand the client-side GO separator.
             command.ExecuteNonQuery()
@@ -111,7 +111,7 @@ Imports System.IO
 
     End Sub
     ''' <summary>
-    ''' Each character below code 128 moves up by 128, and each above 128 moves down by 128. So a
+    ''' Each character below code 128 moves up by 128, and each from 128 up moves down by 128. So a
     ''' second call restores the text. For example, 's' (115) becomes Chr(243), and 243 becomes 115
     ''' again. An empty string comes back empty.
     ''' </summary>
@@ -124,8 +124,6 @@ Imports System.IO
         ' return the original text string.
 
         Dim i As Integer
-        ' A character whose code is exactly 128 matches neither branch. It takes the previous
-        ' character's result, or Chr(0) if it comes first, so the round trip does not hold for it.
         Dim c As Integer
 
         For i = 1 To Len(text)
@@ -133,7 +131,7 @@ Imports System.IO
             ' depends on that code page.
             If Asc(Mid(text, i, 1)) < 128 Then
                 c = Asc(Mid(text, i, 1)) + 128
-            ElseIf Asc(Mid(text, i, 1)) > 128 Then
+            ElseIf Asc(Mid(text, i, 1)) >= 128 Then
                 c = Asc(Mid(text, i, 1)) - 128
             End If
             ' The Mid statement rewrites the ByVal copy, so the caller's string is unchanged.

@@ -75,10 +75,11 @@ Public Class DBDemoSpanish
             Dim assemblyName As [String] = thisAssembly.GetName().Name()
 
             ' Reads the contents of the embedded file.
-            Dim reader As StreamReader = New StreamReader(thisAssembly.GetManifestResourceStream(assemblyName + "." + Names))
-            ' A missing resource yields a null stream, which makes the StreamReader constructor
-            ' throw; the message box then shows the file name before the error is rethrown.
-            Return reader.ReadToEnd()
+            Using reader As StreamReader = New StreamReader(thisAssembly.GetManifestResourceStream(assemblyName + "." + Names))
+                ' A missing resource yields a null stream, which makes the StreamReader constructor
+                ' throw; the message box then shows the file name before the error is rethrown.
+                Return reader.ReadToEnd()
+            End Using
         Catch ex As Exception
             MsgBox("In GetSQL: " & ex.Message & " " & Names, MsgBoxStyle.Critical, "Error")
             Throw ex
@@ -92,10 +93,10 @@ Public Class DBDemoSpanish
     Private Sub ExecuteSql(ByVal DatabaseName As String, ByVal Sql As String)
         Dim Command As SqlCommand = New SqlCommand(Sql, Me.SqlConnection1)
         Command.Connection.Open()
-        ' ChangeDatabase needs the connection already open, and it makes the batch run in the
-        ' named database rather than the master catalog of the connection string.
-        Command.Connection.ChangeDatabase(DatabaseName)
         Try
+            ' ChangeDatabase needs the connection already open, and it makes the batch run in the
+            ' named database rather than the master catalog of the connection string.
+            Command.Connection.ChangeDatabase(DatabaseName)
             ' Only SqlException is shown to the user here; any other failure propagates without a
             ' message box.
             Command.ExecuteNonQuery()
@@ -145,7 +146,7 @@ Public Class DBDemoSpanish
 
     ''' <summary>
     ''' Moves each character across the 128 boundary, so "sgi" (115, 103, 105) becomes the
-    ''' characters 243, 231, 233; applying it twice gives back the input for codes other than 128.
+    ''' characters 243, 231, 233; applying it twice gives back the input.
     ''' </summary>
     Public Function Crypt(ByVal text As String) As String
         Dim text1 As Integer
@@ -155,7 +156,7 @@ Public Class DBDemoSpanish
         For i = 1 To Len(text)
             If Asc(Mid(text, i, 1)) < 128 Then
                 text1 = Asc(Mid(text, i, 1)) + 128
-            ElseIf Asc(Mid(text, i, 1)) > 128 Then
+            ElseIf Asc(Mid(text, i, 1)) >= 128 Then
                 text1 = Asc(Mid(text, i, 1)) - 128
             End If
             ' The Mid statement replaces the character in place in the local copy; the caller's
