@@ -149,19 +149,19 @@ Public Class DBDemoSpanish
     ''' characters 243, 231, 233; applying it twice gives back the input.
     ''' </summary>
     Public Function Crypt(ByVal text As String) As String
-        Dim text1 As Integer
+        Dim c As Integer
         Dim i As Integer
         ' Asc and Chr work on the system ANSI code page, so the codes for characters above 127
         ' depend on the machine's locale.
         For i = 1 To Len(text)
             If Asc(Mid(text, i, 1)) < 128 Then
-                text1 = Asc(Mid(text, i, 1)) + 128
+                c = Asc(Mid(text, i, 1)) + 128
             ElseIf Asc(Mid(text, i, 1)) >= 128 Then
-                text1 = Asc(Mid(text, i, 1)) - 128
+                c = Asc(Mid(text, i, 1)) - 128
             End If
             ' The Mid statement replaces the character in place in the local copy; the caller's
             ' string is left unchanged.
-            Mid(text, i, 1) = Chr(text1)
+            Mid(text, i, 1) = Chr(c)
         Next i
         Return text
     End Function
@@ -175,12 +175,12 @@ Public Class DBDemoSpanish
         Try
             ' CreateSubKey also opens an existing key, so running again overwrites the three
             ' values instead of failing.
-            Dim Key_3 As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\\SIGMA")
-            If Not Key_3 Is Nothing Then
-                Key_3.SetValue("Servidor", "(local)\SGI")
-                Key_3.SetValue("UserId", "sa")
-                Key_3.SetValue("Pwd", "<sa-password>")
-                Key_3.Close()
+            Dim Key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\\SIGMA")
+            If Not Key Is Nothing Then
+                Key.SetValue("Servidor", "(local)\SGI")
+                Key.SetValue("UserId", "sa")
+                Key.SetValue("Pwd", "<sa-password>")
+                Key.Close()
             End If
 
             Dim sPath As String
