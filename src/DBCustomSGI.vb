@@ -37,14 +37,14 @@ Imports System.IO
 
     End Sub
 #End Region
-    Private Function GetSql(ByVal Names As String) As String
+    Private Function GetSql(ByVal FileName As String) As String
         Try
             ' The resource name is the assembly name, a dot, then the file name exactly as
             ' embedded, extension and spaces included. The lookup is case-sensitive. A name with
             ' no match gives Nothing, and the StreamReader constructor then throws, which lands in
             ' the handler below.
-            Dim _Asm As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim Stream As Stream = _Asm.GetManifestResourceStream(_Asm.GetName().Name + "." + Names)
+            Dim thisAssembly As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
+            Dim Stream As Stream = thisAssembly.GetManifestResourceStream(thisAssembly.GetName().Name + "." + FileName)
             Using Reader As New StreamReader(Stream)
                 Return Reader.ReadToEnd()
             End Using

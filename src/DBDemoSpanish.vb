@@ -66,22 +66,22 @@ Public Class DBDemoSpanish
     ''' Returns the full text of an embedded resource named after the assembly, a dot, then the
     ''' given file name, so "Triggers.txt" in assembly "X" is looked up as "X.Triggers.txt".
     ''' </summary>
-    Private Function GetSql(ByVal Names As String) As String
+    Private Function GetSql(ByVal FileName As String) As String
         Try
 
             Dim thisAssembly As Assembly = System.Reflection.Assembly.GetExecutingAssembly()
 
             ' Gets the Assembly name.
-            Dim assemblyName As [String] = thisAssembly.GetName().Name()
+            Dim assemblyName As String = thisAssembly.GetName().Name
 
             ' Reads the contents of the embedded file.
-            Using reader As StreamReader = New StreamReader(thisAssembly.GetManifestResourceStream(assemblyName + "." + Names))
+            Using reader As StreamReader = New StreamReader(thisAssembly.GetManifestResourceStream(assemblyName + "." + FileName))
                 ' A missing resource yields a null stream, which makes the StreamReader constructor
                 ' throw; the message box then shows the file name before the error is rethrown.
                 Return reader.ReadToEnd()
             End Using
         Catch ex As Exception
-            MsgBox("In GetSQL: " & ex.Message & " " & Names, MsgBoxStyle.Critical, "Error")
+            MsgBox("In GetSQL: " & ex.Message & " " & FileName, MsgBoxStyle.Critical, "Error")
             Throw ex
         End Try
     End Function
