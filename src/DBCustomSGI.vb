@@ -147,7 +147,7 @@ Imports System.IO
     Public Sub InstallApp()
         ' Drop and create run from master, because a database cannot be in use by this connection
         ' while it is dropped or created.
-        ExecuteSql("master", GetSql(("DropDB.txt")))
+        ExecuteSql("master", GetSql("DropDB.txt"))
         ' CREATE DATABASE fails if an SGI database still exists, so this depends on DropDB.txt
         ' having removed it.
         ExecuteSql("master", "CREATE DATABASE SGI")

@@ -175,7 +175,7 @@ Public Class DBDemoSpanish
         Try
             ' CreateSubKey also opens an existing key, so running again overwrites the three
             ' values instead of failing.
-            Dim Key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\\SIGMA")
+            Dim Key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\SIGMA")
             If Not Key Is Nothing Then
                 Key.SetValue("Servidor", "(local)\SGI")
                 Key.SetValue("UserId", "sa")
